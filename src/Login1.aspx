@@ -7,6 +7,7 @@
     <p>Password: <asp:TextBox id="txtPassword" TextMode="Password" runat="server" /></p>
     <p><asp:CheckBox id="chkPersistLOgin" Text="Remember me" runat="server" /></p>
     <p><asp:Button id="cmdLogin" Text="Login" OnClick="ProcessLogin" runat="server" /></p>
+    <p><asp:LinkButton id="lBAdd" Text="Add a user" PostBackUrl="CheckPassword.aspx" runat="server" /></p>
     <p><asp:Label id="ErrorMessage" runat="server" /></p>
   </form>
 </body>
