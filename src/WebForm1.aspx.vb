@@ -325,7 +325,7 @@ Public Class WebForm1
     Public Sub Applications_Start()
 
         ' A missing counter row gives 0. GetInt32 needs the column to hold a 32-bit integer.
-        Dim strConn As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & "C:\inetpub\wwwroot\webapplication2\databases\Website.mdb" & ";User ID=Admin;Password="
+        Dim strConn As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Server.MapPath("databases/Website.mdb") & ";User ID=Admin;Password="
         Dim strSQL As String = "SELECT NumberOfHits FROM Counters WHERE CounterType = 'UserCounter'"
 
         ' Create database connection and query
@@ -364,7 +364,7 @@ Public Class WebForm1
         Session.Timeout = 1
 
         ' Connection String
-        Dim strConn As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & "C:\Inetpub\wwwroot\webapplication2\databases\Website.mdb" & ";User ID=Admin;Password="
+        Dim strConn As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Server.MapPath("databases/Website.mdb") & ";User ID=Admin;Password="
 
         ' SQL command
         Dim strSQL As String = "UPDATE Counters SET NumberOfHits = " & _totalNumberOfUsers & " WHERE " & _
