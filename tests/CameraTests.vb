@@ -76,4 +76,16 @@ Public Class CameraTests
         Assert.StartsWith("/Login1.aspx?ReturnUrl=", b.Get("WebForm1.aspx").Location)
     End Sub
 
+    <Fact>
+    Public Sub RedemeSaysTheTimeIsUpAndItsButtonClosesTheWindow()
+        Dim b = New Browser().SignIn().Get("redeme.aspx")
+        Assert.Contains("time is up", b.Field("Label1"))
+        Assert.StartsWith(Closing, b.Post("Button1").Html)
+    End Sub
+
+    <Fact>
+    Public Sub RedirectSaysThereAreTooManyUsers()
+        Assert.StartsWith("too many users... please try again later", New Browser().SignIn().Get("redirect.aspx").Html)
+    End Sub
+
 End Class
