@@ -59,6 +59,7 @@ Public Class CameraTests
         b.Post("butGoTo", "txtGoTo", "140")
         Assert.Equal({"140", "140"}, {b.Field("txtPanVal"), b.Field("PanVal")})
         ' A changed Go to box posts the page back by itself.
+        Assert.Matches("onchange=""[^""]*__doPostBack\(\\&#39;txtGoTo\\&#39;", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "txtGoTo", "txtGoTo", "100")
         Assert.Equal({"100", "100"}, {b.Field("txtPanVal"), b.Field("PanVal")})
         b.Post("butGoTo2", "txtGoTo2", "60")
