@@ -56,7 +56,7 @@ Public Class Site
     End Sub
 
     ''' <summary>Writes a user into users.xml as the site stores one: its SHA1 hash in upper-case hex.</summary>
-    Public Shared Sub AddUser(name As String, password As String)
+    Private Shared Sub AddUser(name As String, password As String)
         Dim doc As New XmlDocument()
         doc.Load(Path.Combine(Folder, "users.xml"))
         doc.DocumentElement.AppendChild(doc.CreateElement(name)).InnerText = PasswordHash(password)
