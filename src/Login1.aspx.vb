@@ -66,7 +66,13 @@ Public Class Login
 		LogPath = Left(strPhysPath, InStrRev(strPhysPath, "\") ) & "log.xml"
 
 		' Creating the node with the username of the logged in user
-		newNode = LogDoc.CreateElement(txtUser.Text)
+		Try
+			newNode = LogDoc.CreateElement(XmlConvert.VerifyNCName(txtUser.Text))
+		Catch xmlErr
+			'a name that is no xml name can't be logged, nor stored in users.xml
+			ErrorMessage.Text = "<b>Invalid username</b> please re-enter..."
+			Return
+		End Try
 
 		' Loading log.xml to the xml Doc
 		LogDoc.Load(LogPath)

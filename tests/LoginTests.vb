@@ -22,6 +22,11 @@ Public Class LoginTests
         Assert.Equal("<b>Invalid password</b> please re-enter...", b.Field("ErrorMessage"))
         Assert.Equal(stranger + 1, LogCount("stranger"))
         Assert.Equal(tester + 1, LogCount(Site.TestUser))
+        ' Names that are no XML names are turned away before they reach the log.
+        For Each name In {"", "new user", "1abc"}
+            b.Post("cmdLogin", "txtUser", name, "txtPassword", Site.TestPassword)
+            Assert.Equal("<b>Invalid username</b> please re-enter...", b.Field("ErrorMessage"))
+        Next
 
         b.Post("cmdLogin", "txtUser", Site.TestUser, "txtPassword", Site.TestPassword)
         Assert.Equal("/WebForm1.aspx", b.Location)
