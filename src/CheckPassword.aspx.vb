@@ -41,6 +41,7 @@ Public Class AddLogin
             xmlPath = Left(stringPath, InStrRev(stringPath, "\")) & "users.xml"    ''''''''''' path name of password database
 
             xmlAddedElement = xmlDoc.CreateElement(txtUser.Text)
+            Xml.XmlConvert.VerifyNCName(txtUser.Text)    ''''''''''' a name that is no xml name would break the database file
 
             stringPassword = System.Web.Security.FormsAuthentication.HashPasswordForStoringInConfigFile(txtPassword.Text, "sha1")
 

@@ -22,10 +22,12 @@ Public Class AddUserTests
     End Sub
 
     <Fact>
-    Public Sub AddingWithAnEmptyNameShowsTheErrorAndLeavesTheUsersAsTheyWere()
+    Public Sub AddingWithANameThatIsNoXmlNameShowsTheErrorAndLeavesTheUsersAsTheyWere()
         Dim before = UsersXml()
         Dim b = New Browser().Get("CheckPassword.aspx").Post("cmdLogin", "txtUser", "", "txtPassword", "pw")
         Assert.Contains("cannot be null or an empty string", b.Field("ErrorMessage"))
+        b.Post("cmdLogin", "txtUser", "1abc", "txtPassword", "pw")
+        Assert.Contains("cannot begin with the '1' character", b.Field("ErrorMessage"))
         Assert.Equal(before, UsersXml())
     End Sub
 
