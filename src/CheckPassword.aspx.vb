@@ -47,6 +47,11 @@ Public Class AddLogin
 
             xmlDoc.Load(xmlPath)    ''''''''''''''''''''''' Open database file
 
+            If xmlDoc.GetElementsByTagName(txtUser.Text).Count > 0 Then
+                ErrorMessage.Text = " This user already exists!!!"    ''''''''''''''' the login only reads the first entry
+                Return
+            End If
+
             xmlNodes = xmlDoc.LastChild
 
             xmlAddedElement.InnerText = stringPassword

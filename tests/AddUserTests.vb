@@ -13,6 +13,9 @@ Public Class AddUserTests
         b.Post("cmdLogin", "txtUser", "ben", "txtPassword", "second")
         Assert.Contains("<ann>" & Site.PasswordHash("first") & "</ann>", UsersXml())
         Assert.Contains("<ben>" & Site.PasswordHash("second") & "</ben>", UsersXml())
+        b.Post("cmdLogin", "txtUser", "ann", "txtPassword", "again")
+        Assert.Equal(" This user already exists!!!", b.Field("ErrorMessage"))
+        Assert.Single(Regex.Matches(UsersXml(), "<ann>"))
 
         For Each user In {"ann:first", "ben:second"}
             Dim login = New Browser().Get("Login1.aspx?ReturnUrl=%2fWebForm1.aspx")
