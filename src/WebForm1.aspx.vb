@@ -77,7 +77,7 @@ Public Class WebForm1
         Response.AppendHeader("Refresh", "30; URL=redeme.aspx")
 
         ' The counters are touched only on the first load. The count must be read before
-        ' Sessions_Start writes it back.
+        ' Sessions_Start writes it back, one higher.
         If (Not Page.IsPostBack) Then
 
             ' Timeout is in minutes.
@@ -311,9 +311,12 @@ Public Class WebForm1
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         System.Web.Security.FormsAuthentication.SignOut()
-        ' This frees the single slot that Sessions_Start checks. The field is Shared, so every
-        ' request in the application sees the same count.
-        _currentNumberOfUsers = _currentNumberOfUsers - 1
+        ' This frees the single slot that Sessions_Start checks, once, and only for the session
+        ' that holds it. The field is Shared, so every request in the application sees the same count.
+        If Session("Counted") Then
+            _currentNumberOfUsers = _currentNumberOfUsers - 1
+            Session.Remove("Counted")
+        End If
         Session.Abandon()
         Session.RemoveAll()
 
@@ -355,8 +358,11 @@ Public Class WebForm1
         If _currentNumberOfUsers >= 1 Then
             Response.Redirect("redirect.aspx")
         Else
-            ' Increment the current number of users
+            ' Increment the current number of users, and the hits written below
             _currentNumberOfUsers = _currentNumberOfUsers + 1
+            _totalNumberOfUsers = _totalNumberOfUsers + 1
+            ' Only this session gives the slot back
+            Session("Counted") = True
         End If
 
 

@@ -46,8 +46,10 @@ Public Class [Global]
 	End Sub
 
 	Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
-		' decrease the number of users
-		WebForm1._currentNumberOfUsers -= 1
+		' decrease the number of users, if this session was counted and has not given its slot back
+		If Session("Counted") Then
+			WebForm1._currentNumberOfUsers -= 1
+		End If
 		' Fires when the session ends
 		Session.Abandon()
 	End Sub

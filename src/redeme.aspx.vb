@@ -19,9 +19,10 @@ Public Class redeme
 	End Sub
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-		If Me.Page.IsPostBack = False Then
-			'decrease the number of users
+		If Me.Page.IsPostBack = False AndAlso Session("Counted") Then
+			'decrease the number of users, once, for the session that was counted
 			WebForm1._currentNumberOfUsers -= 1
+			Session.Remove("Counted")
 		End If
 	End Sub
 

@@ -4,12 +4,12 @@ Public Class CameraTests
     Private Const Closing As String = "<script language='javascript'> { self.close() }</script>"
 
     <Fact>
-    Public Sub TheFirstLoadShowsTheStartPositionsAsksForRedemeAndWritesTheCounterBack()
+    Public Sub TheFirstLoadShowsTheStartPositionsAsksForRedemeAndCountsTheHit()
         Site.Sql("UPDATE Counters SET NumberOfHits = 7")
         Dim b = New Browser().SignIn()
         Assert.Equal("30; URL=redeme.aspx", Assert.Single(b.Response.Headers.GetValues("Refresh")))
         Assert.Equal({"120", "120"}, {b.Field("txtPanVal"), b.Field("txtTiltVal")})
-        Assert.Equal("7", Site.Sql("SELECT NumberOfHits FROM Counters WHERE CounterType = 'UserCounter'"))
+        Assert.Equal("8", Site.Sql("SELECT NumberOfHits FROM Counters WHERE CounterType = 'UserCounter'"))
     End Sub
 
     <Theory>
