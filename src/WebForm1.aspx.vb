@@ -128,8 +128,8 @@ Public Class WebForm1
 
 
     Private Sub butSetMax_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles butSetMax.Click
-        ' A new maximum is checked only against 25 to 215, not against the current minimum.
-        If CDbl(txtSliderValue.Text) < 25 Or CDbl(txtSliderValue.Text) > 215 Then
+        ' A new maximum must be within 25 to 215 and no less than the current minimum.
+        If CDbl(txtSliderValue.Text) < 25 Or CDbl(txtSliderValue.Text) < CDbl(txtSliderMin.Text) Or CDbl(txtSliderValue.Text) > 215 Then
             Label1.Text = "Setting must be between 25 and 215"
         Else
             txtSliderMax.Text = txtSliderValue.Text
@@ -149,7 +149,7 @@ Public Class WebForm1
     End Sub
 
     Private Sub butSetMax2_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles butSetMax2.Click
-        If CDbl(txtSliderValue2.Text) < 25 Or CDbl(txtSliderValue2.Text) > 215 Then
+        If CDbl(txtSliderValue2.Text) < 25 Or CDbl(txtSliderValue2.Text) < CDbl(txtSliderMin2.Text) Or CDbl(txtSliderValue2.Text) > 215 Then
             Label1.Text = "Setting must be between 25 and 215"
         Else
             txtSliderMax2.Text = txtSliderValue2.Text
