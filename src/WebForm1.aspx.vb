@@ -231,7 +231,9 @@ Public Class WebForm1
     Private Sub butGoTo_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles butGoTo.Click
         ' The text is checked as a number first, then assigned as text and converted by the device
         ' property.
-        If Not IsWithinLimits(CDbl(txtGoTo.Text), txtSliderMin.Text, txtSliderMax.Text) Then
+        If IsNumeric(txtGoTo.Text & Chr(0)) = False Then
+            Label1.Text = "only numbers allowed"
+        ElseIf Not IsWithinLimits(CDbl(txtGoTo.Text), txtSliderMin.Text, txtSliderMax.Text) Then
             Label1.Text = "Setting for Pan must be between" & txtSliderMin.Text & " and " & txtSliderMax.Text
         Else
             PhidgetServo.MotorPosition(0) = txtGoTo.Text
@@ -243,7 +245,9 @@ Public Class WebForm1
 
 
     Private Sub butGoTo2_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles butGoTo2.Click
-        If Not IsWithinLimits(CDbl(txtGoTo2.Text), txtSliderMin2.Text, txtSliderMax2.Text) Then
+        If IsNumeric(txtGoTo2.Text & Chr(0)) = False Then
+            Label1.Text = "only numbers allowed"
+        ElseIf Not IsWithinLimits(CDbl(txtGoTo2.Text), txtSliderMin2.Text, txtSliderMax2.Text) Then
             Label1.Text = "Setting for Tilt must be between" & txtSliderMin2.Text & " and " & txtSliderMax2.Text
         Else
             PhidgetServo.MotorPosition(1) = txtGoTo2.Text
@@ -275,7 +279,9 @@ Public Class WebForm1
     End Sub
 
     Private Sub txtGoTo2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtGoTo2.TextChanged
-        If Not IsWithinLimits(CDbl(txtGoTo2.Text), txtSliderMin2.Text, txtSliderMax2.Text) Then
+        If IsNumeric(txtGoTo2.Text & Chr(0)) = False Then
+            Label1.Text = "only numbers allowed"
+        ElseIf Not IsWithinLimits(CDbl(txtGoTo2.Text), txtSliderMin2.Text, txtSliderMax2.Text) Then
             Label1.Text = "Setting for Tilt must be between" & txtSliderMin2.Text & " and " & txtSliderMax2.Text
 
         Else

@@ -68,6 +68,14 @@ Public Class CameraTests
         b.Post(Nothing, "__EVENTTARGET", "txtGoTo", "txtGoTo", "abc")
         Assert.Equal("only numbers allowed", b.Field("Label1"))
         Assert.Equal("100", b.Field("txtPanVal"))
+        ' The tilt box, then each Go to button with its box unchanged, refuse text that is no number.
+        b.Post(Nothing, "__EVENTTARGET", "txtGoTo2", "txtGoTo2", "")
+        Assert.Equal("only numbers allowed", b.Field("Label1"))
+        b.Post("butGoTo2", "txtGoTo2", "")
+        Assert.Equal("only numbers allowed", b.Field("Label1"))
+        b.Post("butGoTo", "txtGoTo", "abc")
+        Assert.Equal("only numbers allowed", b.Field("Label1"))
+        Assert.Equal({"100", "60"}, {b.Field("txtPanVal"), b.Field("txtTiltVal")})
     End Sub
 
     <Fact>
