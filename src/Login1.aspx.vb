@@ -138,7 +138,7 @@ Public Class Login
 		End If
 
 		If blnLoginOK Then
-			cmdSleepClick()
+			SignIn()
 		End If
 	End Sub
 
@@ -146,7 +146,7 @@ Public Class Login
 		Return System.Web.Security.FormsAuthentication.HashPasswordForStoringInConfigFile(aPassword, "sha1")
 	End Function
 
-	Function cmdSleepClick()
+	Function SignIn()
 		System.Web.Security.FormsAuthentication.RedirectFromLoginPage(txtUser.Text, chkPersistLOgin.Checked)
 	End Function
 
