@@ -45,7 +45,6 @@ Public Class Login
 		Dim strUserName As String
 		Dim strPWord As String
 		Dim xmlDoc As XmlDocument
-		Dim xmlDoc_users As XmlDocument
 		Dim xmlErr As Exception
 		Dim xmlSearchlist As XmlNodeList
 		Dim strPhysPath As String
@@ -106,7 +105,6 @@ Public Class Login
 		'load up the doc for retrieval of variables
 		xmlDoc = New XmlDocument()
 		xmlDoc.XmlResolver = Nothing
-		xmlDoc_users = New XmlDocument()
 		ErrorMessage.Text = ""
 		Try
 			'try and load the xml file

@@ -102,8 +102,6 @@ Public Class WebForm1
         If IsWithinLimits(CDbl(txtTiltVal.Text), txtSliderMin2.Text, txtSliderMax2.Text) Then
             PhidgetServo.MotorPosition(1) = txtTiltVal.Text
         End If
-        Dim sIPAddress As String
-        sIPAddress = Request.UserHostAddress.ToString
     End Sub
 
     ''' <summary>
