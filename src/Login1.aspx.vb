@@ -16,7 +16,7 @@ Public Class Login
 	Protected WithEvents cmdLogin As System.Web.UI.WebControls.Button
 	Protected WithEvents txtUser As System.Web.UI.WebControls.TextBox
 	Protected WithEvents ErrorMessage As System.Web.UI.WebControls.Label
-	Protected WithEvents chkPersistLOgin As System.Web.UI.WebControls.CheckBox
+	Protected WithEvents chkPersistLogin As System.Web.UI.WebControls.CheckBox
 	Protected WithEvents txtPassword As System.Web.UI.WebControls.TextBox
 	Protected WithEvents lBAdd As System.Web.UI.WebControls.LinkButton
 
@@ -145,7 +145,7 @@ Public Class Login
 	End Function
 
 	Function SignIn()
-		System.Web.Security.FormsAuthentication.RedirectFromLoginPage(txtUser.Text, chkPersistLOgin.Checked)
+		System.Web.Security.FormsAuthentication.RedirectFromLoginPage(txtUser.Text, chkPersistLogin.Checked)
 	End Function
 
 End Class

@@ -17,7 +17,7 @@
         <td><asp:Label id="Label6" Text="Pan limits" runat="server" /></td>
         <td><asp:TextBox id="txtSliderMin" Text="25" runat="server" /> to <asp:TextBox id="txtSliderMax" Text="215" runat="server" /></td>
         <td><asp:TextBox id="txtSliderValue" runat="server" /> <asp:Button id="butSetMin" Text="Set min" runat="server" />
-          <asp:Button id="butSetMax" Text="Set max" runat="server" /> <asp:CustomValidator id="CustxtSliderValue" runat="server" /></td>
+          <asp:Button id="butSetMax" Text="Set max" runat="server" /> <asp:CustomValidator id="CusTxtSliderValue" runat="server" /></td>
       </tr>
       <tr>
         <td><asp:Label id="Label3" Text="Tilt" runat="server" /></td>

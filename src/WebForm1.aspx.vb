@@ -12,7 +12,7 @@ Public Class WebForm1
     Protected WithEvents CusTxtGoTo2 As System.Web.UI.WebControls.CustomValidator
     Protected WithEvents Label7 As System.Web.UI.WebControls.Label
     Protected WithEvents CusTxtLeftRight As System.Web.UI.WebControls.CustomValidator
-    Protected WithEvents CustxtSliderValue As System.Web.UI.WebControls.CustomValidator
+    Protected WithEvents CusTxtSliderValue As System.Web.UI.WebControls.CustomValidator
     Protected WithEvents CusTxtSliderValue2 As System.Web.UI.WebControls.CustomValidator
     Protected WithEvents Label6 As System.Web.UI.WebControls.Label
     Protected WithEvents CusTxtUpDown As System.Web.UI.WebControls.CustomValidator
